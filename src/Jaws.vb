@@ -1,0 +1,112 @@
+Module Jaws
+    Dim CheminJaws As String
+    Public Sub ChercheCheminJaws(ByVal NomScript As String, ByVal chemin_exe As String)
+        Try
+            Dim Dossier As String
+            Dim Dossiers() As String
+            Dim NumDoss As String
+            Dim emplacementjaws As String
+            NumDoss = ""
+            emplacementjaws = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Freedom Scientific\jaws\"
+            If Not IO.Directory.Exists(emplacementjaws) Then
+                'essaie vista
+                emplacementjaws = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Roaming\Freedom Scientific\jaws\"
+                If Not IO.Directory.Exists(emplacementjaws) Then
+                    GoTo Non_Reconnu
+                End If
+            End If
+            'on suppose qu'il y a un seul dossier
+            Dossiers = IO.Directory.GetDirectories(emplacementjaws)
+            ' Only the last folder returned is kept; with no subfolder, NumDoss stays empty.
+            For Each Dossier In Dossiers
+                NumDoss = Dossier
+            Next
+            Cheminjaws = ajoutbackslash(NumDoss) & "settings\fra"
+            If Not IO.Directory.Exists(Cheminjaws) Then
+                Cheminjaws = ajoutbackslash(emplacementjaws) & "settings\frc"
+                If Not IO.Directory.Exists(Cheminjaws) Then
+                    GoTo Non_Reconnu
+                End If
+            End If
+            ' Jumps past the fallback path so that a folder found above is kept.
+            GoTo Range
+Non_Reconnu:
+
+            Cheminjaws = ("C:\JAWS\settings\fra")
+Range:     RangeScript(NomScript, chemin_exe)
+
+        Catch ex As Exception
+            MsgBox("Erreur dans jaws: " & ex.Message)
+        End Try
+    End Sub
+    Private Sub RangeScript(ByVal nom As String, ByVal chemin_exe As String)
+        Try
+            Dim Emplacement As String
+            Dim Dest As String
+            Dim Extensions() As String
+            Dim i As Integer
+            Extensions = {"jcf", "jdf", "jkm", "jsb", "jsd", "jss"}
+            Dim chk As Boolean = True
+            Dim rep As Boolean = True
+            Dim chemin_script As String
+            ' Runs at most twice: first into CheminJaws, then once into the folder the user types.
+            Do
+                For i = 0 To Extensions.Length - 1
+                    Emplacement = chemin_exe & nom & "." & Extensions(i)
+                    If System.IO.File.Exists(Emplacement) Then
+                        Dest = ajoutbackslash(CheminJaws) & nom & "." & Extensions(i)
+                        ' Existing files are never overwritten. chk stays True only when nothing
+                        ' was copied, for example when all six files are already present or none
+                        ' exist beside the program.
+                        If Not System.IO.File.Exists(Dest) Then
+                            System.IO.File.Copy(Emplacement, Dest)
+                            chk = False
+                        End If
+                    End If
+                Next
+                ' On the second pass, leave right after copying, with no further message.
+                If rep = False Then Exit Sub
+                Dim messag As String
+                If chk Then
+                    MsgBox("le script de jaws est déja installé")
+                    Exit Sub
+                End If
+                Messag = "Le script de jaws pour les messages peut-être remplacé par une voix choisie dans le menu voix"
+
+                MessageBox.Show(Messag)
+                chemin_script = InputBox("Chemin des scripts de jaws", "", CheminJaws)
+                ' Cancel or an empty entry returns "" and stops here.
+                If chemin_script = "" Then Exit Sub
+                ' One trailing backslash is dropped for the existence check, then added back
+                ' below.
+                chemin_script = Sansbackslash(chemin_script)
+                If IO.Directory.Exists(chemin_script) = False Then
+                    System.Windows.Forms.MessageBox.Show("chemin inconnu")
+                    Exit Sub
+                End If
+                CheminJaws = ajoutbackslash(chemin_script)
+                rep = False
+            Loop
+        Catch ex As Exception
+            MsgBox("Erreur dans RangeScript: " & ex.Message)
+        End Try
+    End Sub
+
+    Private Function ajoutbackslash(ByVal nom As String) As String
+        If nom.EndsWith("\") = False Then nom = nom & "\"
+        Return nom
+    End Function
+    ''' <summary>
+    ''' Removes at most one trailing backslash; empty input returns empty.
+    ''' </summary>
+    Private Function Sansbackslash(ByVal nom As String) As String
+        If nom.Length > 0 Then
+            If nom.EndsWith("\") Then
+                nom = nom.Substring(0, nom.Length - 1)
+            End If
+        Else
+            nom = ""
+        End If
+        Return nom
+    End Function
+End Module
