@@ -23,7 +23,7 @@ Module Jaws
             Next
             Cheminjaws = ajoutbackslash(NumDoss) & "settings\fra"
             If Not IO.Directory.Exists(Cheminjaws) Then
-                Cheminjaws = ajoutbackslash(emplacementjaws) & "settings\frc"
+                Cheminjaws = ajoutbackslash(NumDoss) & "settings\frc"
                 If Not IO.Directory.Exists(Cheminjaws) Then
                     GoTo Non_Reconnu
                 End If

@@ -72,4 +72,11 @@ Public Class JawsTests
         Assert.Equal({"message", "prompt", "message"}, Installe(inconnu))
         Assert.False(Directory.Exists(inconnu))
     End Sub
+
+    <Fact>
+    Public Sub Installe_dans_frc_sans_dossier_fra()
+        Dim frc = Settings("frc")
+        Assert.Equal({"message", "prompt"}, Installe(Nothing))
+        Assert.Equal("jss", File.ReadAllText(Path.Combine(frc, "App.jss")))
+    End Sub
 End Class
