@@ -74,9 +74,14 @@ Public Class JawsTests
     End Sub
 
     <Fact>
-    Public Sub Installe_dans_frc_sans_dossier_fra()
+    Public Sub Installe_dans_frc_sans_dossier_fra_puis_sous_Roaming()
         Dim frc = Settings("frc")
         Assert.Equal({"message", "prompt"}, Installe(Nothing))
         Assert.Equal("jss", File.ReadAllText(Path.Combine(frc, "App.jss")))
+
+        Directory.Delete(Path.Combine(Racine, "Freedom Scientific"), True)
+        Dim roaming = Directory.CreateDirectory(Path.Combine(Racine, "Roaming", "Freedom Scientific", "jaws", "2020", "settings", "fra")).FullName
+        Assert.Equal({"message", "prompt"}, Installe(Nothing))
+        Assert.Equal("jsd", File.ReadAllText(Path.Combine(roaming, "App.jsd")))
     End Sub
 End Class
