@@ -9,8 +9,8 @@ Public Class JawsTests
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Racine)
     End Sub
 
-    Private Function Settings(ByVal langue As String) As String
-        Return Directory.CreateDirectory(Path.Combine(Racine, "Freedom Scientific", "jaws", "2020", "settings", langue)).FullName
+    Private Function Settings(ByVal langue As String, Optional ByVal sous As String = "") As String
+        Return Directory.CreateDirectory(Path.Combine(Racine, sous, "Freedom Scientific", "jaws", "2020", "settings", langue)).FullName
     End Function
 
     ' Runs the install, answering each dialog as it opens: a message box is closed, the
@@ -29,7 +29,7 @@ Public Class JawsTests
                         f.DialogResult = DialogResult.OK
                     Else
                         vus.Add("prompt")
-                        If reponse IsNot Nothing Then saisie.Text = reponse
+                        saisie.Text = reponse
                         f.DialogResult = If(reponse Is Nothing, DialogResult.Cancel, DialogResult.OK)
                     End If
                     Exit For
@@ -80,7 +80,7 @@ Public Class JawsTests
         Assert.Equal("jss", File.ReadAllText(Path.Combine(frc, "App.jss")))
 
         Directory.Delete(Path.Combine(Racine, "Freedom Scientific"), True)
-        Dim roaming = Directory.CreateDirectory(Path.Combine(Racine, "Roaming", "Freedom Scientific", "jaws", "2020", "settings", "fra")).FullName
+        Dim roaming = Settings("fra", "Roaming")
         Assert.Equal({"message", "prompt"}, Installe(Nothing))
         Assert.Equal("jsd", File.ReadAllText(Path.Combine(roaming, "App.jsd")))
     End Sub
