@@ -47,6 +47,7 @@ Range:     RangeScript(NomScript, chemin_exe)
             Dim i As Integer
             Extensions = {"jcf", "jdf", "jkm", "jsb", "jsd", "jss"}
             Dim chk As Boolean = True
+            Dim trouve As Boolean = False
             Dim rep As Boolean = True
             Dim chemin_script As String
             ' Runs at most twice: first into CheminJaws, then once into the folder the user types.
@@ -54,10 +55,10 @@ Range:     RangeScript(NomScript, chemin_exe)
                 For i = 0 To Extensions.Length - 1
                     Emplacement = chemin_exe & nom & "." & Extensions(i)
                     If System.IO.File.Exists(Emplacement) Then
+                        trouve = True
                         Dest = ajoutbackslash(CheminJaws) & nom & "." & Extensions(i)
                         ' Existing files are never overwritten. chk stays True only when nothing
-                        ' was copied, for example when all six files are already present or none
-                        ' exist beside the program.
+                        ' was copied; with no file beside the program, trouve stays False.
                         If Not System.IO.File.Exists(Dest) Then
                             System.IO.File.Copy(Emplacement, Dest)
                             chk = False
@@ -67,6 +68,10 @@ Range:     RangeScript(NomScript, chemin_exe)
                 ' On the second pass, leave right after copying, with no further message.
                 If rep = False Then Exit Sub
                 Dim messag As String
+                If Not trouve Then
+                    MsgBox("le script de jaws est introuvable")
+                    Exit Sub
+                End If
                 If chk Then
                     MsgBox("le script de jaws est déja installé")
                     Exit Sub
