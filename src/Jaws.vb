@@ -21,10 +21,10 @@ Module Jaws
             For Each Dossier In Dossiers
                 NumDoss = Dossier
             Next
-            Cheminjaws = ajoutbackslash(NumDoss) & "settings\fra"
-            If Not IO.Directory.Exists(Cheminjaws) Then
-                Cheminjaws = ajoutbackslash(NumDoss) & "settings\frc"
-                If Not IO.Directory.Exists(Cheminjaws) Then
+            CheminJaws = ajoutbackslash(NumDoss) & "settings\fra"
+            If Not IO.Directory.Exists(CheminJaws) Then
+                CheminJaws = ajoutbackslash(NumDoss) & "settings\frc"
+                If Not IO.Directory.Exists(CheminJaws) Then
                     GoTo Non_Reconnu
                 End If
             End If
@@ -32,7 +32,7 @@ Module Jaws
             GoTo Range
 Non_Reconnu:
 
-            Cheminjaws = ("C:\JAWS\settings\fra")
+            CheminJaws = ("C:\JAWS\settings\fra")
 Range:     RangeScript(NomScript, chemin_exe)
 
         Catch ex As Exception
