@@ -67,7 +67,6 @@ Range:     RangeScript(NomScript, chemin_exe)
                 Next
                 ' On the second pass, leave right after copying, with no further message.
                 If rep = False Then Exit Sub
-                Dim messag As String
                 If Not trouve Then
                     MsgBox("le script de jaws est introuvable")
                     Exit Sub
@@ -76,9 +75,7 @@ Range:     RangeScript(NomScript, chemin_exe)
                     MsgBox("le script de jaws est déja installé")
                     Exit Sub
                 End If
-                Messag = "Le script de jaws pour les messages peut-être remplacé par une voix choisie dans le menu voix"
-
-                MessageBox.Show(Messag)
+                MessageBox.Show("Le script de jaws pour les messages peut-être remplacé par une voix choisie dans le menu voix")
                 chemin_script = InputBox("Chemin des scripts de jaws", "", CheminJaws)
                 ' Cancel or an empty entry returns "" and stops here.
                 If chemin_script = "" Then Exit Sub
