@@ -46,9 +46,9 @@ Range:     RangeScript(NomScript, chemin_exe)
             Dim Extensions() As String
             Dim i As Integer
             Extensions = {"jcf", "jdf", "jkm", "jsb", "jsd", "jss"}
-            Dim chk As Boolean = True
+            Dim dejaInstalle As Boolean = True
             Dim trouve As Boolean = False
-            Dim rep As Boolean = True
+            Dim premierPassage As Boolean = True
             Dim chemin_script As String
             ' Runs at most twice: first into CheminJaws, then once into the folder the user types.
             Do
@@ -57,21 +57,21 @@ Range:     RangeScript(NomScript, chemin_exe)
                     If System.IO.File.Exists(Emplacement) Then
                         trouve = True
                         Dest = ajoutbackslash(CheminJaws) & nom & "." & Extensions(i)
-                        ' Existing files are never overwritten. chk stays True only when nothing
+                        ' Existing files are never overwritten. dejaInstalle stays True only when nothing
                         ' was copied; with no file beside the program, trouve stays False.
                         If Not System.IO.File.Exists(Dest) Then
                             System.IO.File.Copy(Emplacement, Dest)
-                            chk = False
+                            dejaInstalle = False
                         End If
                     End If
                 Next
                 ' On the second pass, leave right after copying, with no further message.
-                If rep = False Then Exit Sub
+                If premierPassage = False Then Exit Sub
                 If Not trouve Then
                     MsgBox("le script de jaws est introuvable")
                     Exit Sub
                 End If
-                If chk Then
+                If dejaInstalle Then
                     MsgBox("le script de jaws est déja installé")
                     Exit Sub
                 End If
@@ -87,7 +87,7 @@ Range:     RangeScript(NomScript, chemin_exe)
                     Exit Sub
                 End If
                 CheminJaws = ajoutbackslash(chemin_script)
-                rep = False
+                premierPassage = False
             Loop
         Catch ex As Exception
             MsgBox("Erreur dans RangeScript: " & ex.Message)
